@@ -7,6 +7,7 @@ Public Class JobTests
 
     Private Shared ReadOnly enc As Encoding = Encoding.GetEncoding(28591)
     Private Shared ReadOnly nl As String = Environment.NewLine
+    Private Shared ReadOnly exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BookmarkGen.exe")
     Private Const head As String = "javascript:(function () {"
     Private Const tail As String = "}) ();"
 
@@ -18,7 +19,7 @@ Public Class JobTests
             Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(dir, files(i))))
             File.WriteAllText(Path.Combine(dir, files(i)), files(i + 1), enc)
         Next
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BookmarkGen.exe") & """")
+        Dim psi As New ProcessStartInfo("mono", """" & exe & """")
         psi.WorkingDirectory = dir
         psi.UseShellExecute = False
         Using p As Process = Process.Start(psi)
@@ -81,7 +82,7 @@ Public Class JobTests
         Assert.Equal(head & temporary.Replace(nl, "") & tail, Read(dir, "Bookmarks/Generate/Generate Temporary Bm.txt"))
         Assert.True(Directory.Exists(Path.Combine(dir, "Bookmarks/Generate/Source")))
         Assert.Equal(engine & nl, Read(dir, "Bookmarks/Generate/Engine.txt"))
-        Assert.Equal(File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BookmarkGen.exe")), File.ReadAllBytes(Path.Combine(dir, "Bookmarks/Generate/BookmarkGen.exe")))
+        Assert.Equal(File.ReadAllBytes(exe), File.ReadAllBytes(Path.Combine(dir, "Bookmarks/Generate/BookmarkGen.exe")))
     End Sub
 
 End Class
