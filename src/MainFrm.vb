@@ -204,13 +204,14 @@ Public Class MainFrm
 					If line.[Equals]("que = [") Then
 						i = 0
 						s = 1
+						qu.Clear()
 					ElseIf line.[Equals]("ans = [") Then
 						i = 0
 						s = 2
 					ElseIf line.Length > 0 AndAlso line.Substring(0, 1) = """" Then
 						If s = 1 Then
 							qu.Add(line)
-						ElseIf s = 2 Then
+						ElseIf s = 2 AndAlso i < qu.Count Then
 							Dim a As Item = New Item(qu(i), line)
 							' IndexOf uses Item.Equals, so a question and answer pair seen in an
 							' earlier file is added only once.

@@ -70,6 +70,9 @@ Public Class JobTests
         lines.Add("run ();")
         Assert.Equal(String.Join(nl, lines) & nl, combined)
         Assert.Equal(head & "var e = 1;" & String.Join("", lines) & tail, Read(dir, "Bookmarks/Combined Bm.txt"))
+        ' A second question block starts a new list, and an answer with no question is passed over.
+        dir = Start("Engine.txt", "var e = 1;", "Source/C.txt", "que = [" & nl & """Q1""," & nl & "];" & nl & "ans = [" & nl & """A1""," & nl & "];" & nl & "que = [" & nl & """Q2""," & nl & "];" & nl & "ans = [" & nl & """A2""," & nl & """A3""," & nl & "];")
+        Assert.Equal("que = [" & nl & """Q1""," & nl & """Q2""," & nl & "];" & nl & "ans = [" & nl & """A1""," & nl & """A2""," & nl & "];" & nl & "run ();" & nl, Read(dir, "Combined.txt"))
     End Sub
 
     <Fact>
