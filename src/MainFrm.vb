@@ -122,8 +122,6 @@ Public Class MainFrm
 		Dim preLine As String = ""
 		Dim line As String = ""
 		Dim sr As StreamReader = New StreamReader(fe, enc)
-		Dim i As Integer = 0
-		Dim j As Integer = 0
 		preLine = preLine & "var text = ""javascript:(function () {"
 		Do
 			line = sr.ReadLine()
